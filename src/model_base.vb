@@ -49,6 +49,8 @@ Public MustInherit Class model_base : Implements INotifyPropertyChanged,
 #End Region
 #Region "IEditableObject"
     Public Overridable Sub BeginEdit() Implements IEditableObject.BeginEdit
+        ' A second call while editing keeps the first snapshot.
+        If backup_props IsNot Nothing Then Exit Sub
         Dim Currentproperties() As PropertyInfo
         ' Only properties with a public setter are captured, so isinEdit (private setter) is never
         ' part of the snapshot.
@@ -99,8 +101,7 @@ Public MustInherit Class model_base : Implements INotifyPropertyChanged,
         Next I
         backup_props = Nothing
         isinEdit = False
-        ' Overrides the HasChanges value restored from the snapshot.
-        HasChanges = False
+        ' HasChanges keeps the value restored from the snapshot.
     End Sub
 #End Region
 #Region "IDisposable Support"

@@ -20,5 +20,11 @@ Public Class EditTests
         c.Code = "GBP"
         c.EndEdit()
         Assert.Equal("GBP", c.Code)
+        c.BeginEdit()
+        c.Code = "CHF"
+        c.BeginEdit()
+        c.CancelEdit()
+        Assert.Equal("GBP", c.Code)
+        Assert.True(c.HasChanges)
     End Sub
 End Class
